@@ -1,0 +1,60 @@
+Option Explicit On
+Option Strict On
+
+Public Class frmMain
+
+    ''' <summary>
+    ''' Rendering resumes only from status 2 and pauses only from status 3. Other states are left
+    ''' alone.
+    ''' </summary>
+    Private Sub frmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+        If oglMain.OpenGLStatus = 2 Then
+            oglMain.ActivateOpenGL()
+        End If
+    End Sub
+
+    Private Sub frmMain_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
+        If oglMain.OpenGLStatus = 3 Then
+            oglMain.DeactivateOpenGL()
+        End If
+    End Sub
+
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        oglMain.UnloadOpenGL()
+    End Sub
+
+    Private Sub frmMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+        Dim Temp As UInteger
+
+        ' "a" toggles pause by hand. "e" shows one pending OpenGL error code, which glGetError
+        ' also clears. Space is the only game key.
+        Select Case e.KeyChar.ToString
+            Case "a"
+                If oglMain.OpenGLStatus = 2 Then
+                    oglMain.ActivateOpenGL()
+                ElseIf oglMain.OpenGLStatus = 3 Then
+                    oglMain.DeactivateOpenGL()
+                End If
+            Case "e"
+                Temp = VBGL.GL.glGetError()
+                MessageBox.Show(Temp.ToString & ": " & VBGL.GLU.gluwErrorString(Temp))
+            Case " "
+                mdlGame.InputButton()
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' The context must exist before RunOpenGL, which acts only at status 1.
+    ''' </summary>
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        oglMain.LoadOpenGL()
+        oglMain.RunOpenGL()
+    End Sub
+
+    ''' <summary>
+    ''' Sizes are stored in every state, but the view is reset only once running.
+    ''' </summary>
+    Private Sub frmMain_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
+        oglMain.ContextChanged()
+    End Sub
+End Class
