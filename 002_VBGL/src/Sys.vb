@@ -88,6 +88,13 @@ Public Module Sys
     ' Declarations
     Private Declare Function GetPixelFormat Lib "gdi32.dll" (ByVal hdc As IntPtr) As Integer
 
+    ''' <summary>
+    ''' Returns the format of the device that best matches ppfd, or 0 when none does.
+    ''' </summary>
+    Private Declare Function ChoosePixelFormat Lib "gdi32.dll" (ByVal hdc As IntPtr, ByRef ppfd As PIXELFORMATDESCRIPTOR) As Integer
+
+    Private Declare Function SetPixelFormat Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal format As Integer, ByRef ppfd As PIXELFORMATDESCRIPTOR) As Boolean
+
     ' wgl Extension Procedures
 
     Private Declare Function wglCreateContext Lib "opengl32.dll" (ByVal hdc As IntPtr) As IntPtr
@@ -125,6 +132,28 @@ Public Module Sys
 
     Public Function swGetDevice(ByVal hWnd As IntPtr) As IntPtr
         Return GetDC(hWnd)
+    End Function
+
+    ''' <summary>
+    ''' Chooses and sets an RGBA pixel format that draws OpenGL to the window, double buffered when
+    ''' asked, with 24 colour and 16 depth bits. Returns False when no format fits or it can't be
+    ''' set; swCreateContext needs it set first.
+    ''' </summary>
+    Public Function swChoosePixelFormat(ByVal hDC As IntPtr, ByVal DoubleBuffered As Boolean) As Boolean
+        Dim pfd As PIXELFORMATDESCRIPTOR
+        Dim Format As Integer
+
+        pfd.nSize = Marshal.SizeOf(pfd)
+        pfd.nVersion = 1
+        pfd.dwFlags = PFD_DRAW_TO_WINDOW Or PFD_SUPPORT_OPENGL Or If(DoubleBuffered, PFD_DOUBLEBUFFER, 0S)
+        pfd.iPixelType = PFD_TYPE_RGBA
+        pfd.cColorBits = 24
+        pfd.cDepthBits = 16
+        pfd.iLayerType = PFD_MAIN_PLANE
+
+        Format = ChoosePixelFormat(hDC, pfd)
+        If Format = 0 Then Return False
+        Return SetPixelFormat(hDC, Format, pfd)
     End Function
 
     ''' <summary>

@@ -10,6 +10,9 @@ Partial Public Class WebGL
         MyBase.Dispose(disposing)
     End Sub
 
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
 #Region " Component Designer generated code "
 
     'NOTE: The following procedure is required by the Windows Form Designer

@@ -4,7 +4,7 @@
 ' This OCX has 3 states:
 ' OGLStatus=0:  OGL not configured (Click to create ctx & demo)
 ' OGLStatus=1:  OGL ready, not running (Click to run OGL)
-' OGLStatus=2:  OGL ready&running
+' OGLStatus=3:  OGL ready&running
 '
 '**********************************************************
 
