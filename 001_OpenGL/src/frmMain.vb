@@ -23,6 +23,14 @@ Public Class frmMain
         oglMain.UnloadOpenGL()
     End Sub
 
+    ''' <summary>
+    ''' Mono's DoEvents, which the frame loop runs, takes the quit that closing posts, so the
+    ''' message loop is ended here.
+    ''' </summary>
+    Private Sub frmMain_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        Application.ExitThread()
+    End Sub
+
     Private Sub frmMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         Dim Temp As UInteger
 
@@ -48,6 +56,13 @@ Public Class frmMain
     ''' </summary>
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         oglMain.LoadOpenGL()
+    End Sub
+
+    ''' <summary>
+    ''' The frame loop starts once the window is shown: under Mono a window is not mapped until Load
+    ''' returns, so a loop entered from Load never shows a frame.
+    ''' </summary>
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         oglMain.RunOpenGL()
     End Sub
 

@@ -52,10 +52,11 @@ Module mdlFiles
 
     'Load the game data.
     Public Sub LoadFiles()
-        ' File names are appended directly to DataPath, so it must end in a backslash.
+        ' File names are appended directly to DataPath, so it must end in the system's directory
+        ' separator ("\" on Windows); under Mono, New Bitmap fails on a path with "\".
         DataPath = Application.StartupPath
-        If Not DataPath.EndsWith("\") Then
-            DataPath &= "\"
+        If Not DataPath.EndsWith(IO.Path.DirectorySeparatorChar) Then
+            DataPath &= IO.Path.DirectorySeparatorChar
         End If
 
         Try

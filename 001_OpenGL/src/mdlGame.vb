@@ -29,12 +29,12 @@ Friend Module mdlGame
                 ' The bouncer stops at either border. The field runs from 0 to 1 across.
                 BouncerPosX += BouncerVelX * SecondsPassed
 
-                If BouncerPosX <= mdlFiles.FieldBordersSize Then
+                If BouncerPosX < mdlFiles.FieldBordersSize Then
                     BouncerPosX = mdlFiles.FieldBordersSize
                     BouncerVelX = 0
                 End If
 
-                If BouncerPosX >= 1 - mdlFiles.FieldBordersSize Then
+                If BouncerPosX > 1 - mdlFiles.FieldBordersSize Then
                     BouncerPosX = 1 - mdlFiles.FieldBordersSize
                     BouncerVelX = 0
                 End If
@@ -98,6 +98,33 @@ Friend Module mdlGame
         End If
 
         If Temp <> BallVelAng Then CollisionOccured()
+    End Sub
+
+    ''' <summary>
+    ''' Bricks stand where DrawGamePlay draws them. The first standing brick that the ball reaches
+    ''' is hit, so one frame bounces off one brick only. A type with no hits to destroy is empty.
+    ''' </summary>
+    Private Sub CollisionBallBrick()
+        Dim CentreX, CentreY As Double
+
+        For Row As Integer = 0 To mdlFiles.LevelRowsCount - 1
+            For Col As Integer = 0 To mdlFiles.LevelBricksInRow - 1
+                If mdlFiles.Level(Row, Col).HitsToDestroy > 0 Then
+                    CentreX = mdlFiles.FieldOffsetsSide + mdlFiles.FieldBordersSize + (Col + 0.5) * mdlFiles.LevelBricksWidth
+                    CentreY = 1 - mdlFiles.FieldOffsetsTop - (Row + 0.5) * mdlFiles.LevelBricksHeight
+
+                    Dist = Math.Sqrt((BallPosX - CentreX) ^ 2 + (BallPosY - CentreY) ^ 2)
+                    PlaneAng = Math.Atan2(BallPosY - CentreY, BallPosX - CentreX) / (Math.PI / 180)
+                    If PlaneAng < 0 Then PlaneAng += 360
+
+                    If Dist < mdlFiles.BallSize + BrickRadius(PlaneAng) Then
+                        BrickHit(Row, Col)
+                        CollisionOccured()
+                        Exit Sub
+                    End If
+                End If
+            Next
+        Next
     End Sub
 
     Private Sub CollisionOccured()

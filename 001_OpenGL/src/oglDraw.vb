@@ -45,6 +45,39 @@ Friend Module oglDraw
         DrawInfoQuad(0.2, 0.1, 0.6, 0.3)
     End Sub
 
+    ''' <summary>
+    ''' Bricks fill the width between the side offsets and the borders and rows run down from the
+    ''' top offset, as CollisionBallBrick places them. A brick's type list and texture are 1-based.
+    ''' </summary>
+    Private Sub DrawGamePlay()
+        VBGL.GL.glCallList(MyLists(0))
+        VBGL.GL.glCallList(MyLists(1))
+
+        For Row As Integer = 0 To mdlFiles.LevelRowsCount - 1
+            For Col As Integer = 0 To mdlFiles.LevelBricksInRow - 1
+                ' A type with no hits to destroy is an empty cell.
+                If mdlFiles.Level(Row, Col).HitsToDestroy > 0 Then
+                    VBGL.GL.glPushMatrix()
+                    VBGL.GL.glTranslated(mdlFiles.FieldOffsetsSide + mdlFiles.FieldBordersSize + Col * mdlFiles.LevelBricksWidth, _
+                     1 - mdlFiles.FieldOffsetsTop - (Row + 1) * mdlFiles.LevelBricksHeight, 0)
+                    VBGL.GL.glBindTexture(VBGL.GL.GL_TEXTURE_2D, MyTextures(TexturesBricksStart + mdlFiles.Level(Row, Col).Texture - 1))
+                    VBGL.GL.glCallList(MyLists(ListsBricksStart + mdlFiles.Level(Row, Col).TypeIndex - 1))
+                    VBGL.GL.glPopMatrix()
+                End If
+            Next
+        Next
+
+        VBGL.GL.glPushMatrix()
+        VBGL.GL.glTranslated(BallPosX, BallPosY, 0)
+        VBGL.GL.glCallList(MyLists(2))
+        VBGL.GL.glPopMatrix()
+
+        VBGL.GL.glPushMatrix()
+        VBGL.GL.glTranslated(BouncerPosX, mdlFiles.FieldOffsetsBouncer, 0)
+        VBGL.GL.glCallList(MyLists(3))
+        VBGL.GL.glPopMatrix()
+    End Sub
+
     Private Sub DrawGameOver()
         Dim Digits As Integer
 

@@ -68,8 +68,10 @@ Friend Module oglMain
         If oglStatus = 2 Then
             oglStatus = 3
 
-            ' Restarting the FPS counter keeps paused time out of the average.
+            ' Restarting the counters keeps paused time out of the FPS average and out of the
+            ' ball's moves.
             SetCounterActive(FPS, True)
+            SetCounterActive(Timer, True)
         End If
     End Sub
 
@@ -93,9 +95,31 @@ Friend Module oglMain
     End Sub
 
     'Private Sub
+    ''' <summary>
+    ''' The frame loop. It starts the game at its title screen and ends when UnloadOpenGL drops the
+    ''' status to 0. Paused (status 2), it keeps the messages going and moves and draws nothing.
+    ''' </summary>
+    Private Sub MainLoop()
+        oglStatus = 2
+        ActivateOpenGL()
+        GameInit()
+
+        Do While oglStatus > 0
+            Application.DoEvents()
+
+            If oglStatus = 3 Then
+                TimeFrame()
+                GameFrame()
+                PreDraw()
+                ReDraw()
+                VBGL.Sys.swSwapBuffers(hDC)
+            End If
+        Loop
+    End Sub
+
     Private Sub LoadSizes()
         ' If the form is unavailable, the previous sizes are kept.
-        If Not (mdlLoader.MainForm Is Nothing Or mdlLoader.MainForm.IsDisposed) Then
+        If Not (mdlLoader.MainForm Is Nothing OrElse mdlLoader.MainForm.IsDisposed) Then
             SizeX = mdlLoader.MainForm.ClientRectangle.Width
             SizeY = mdlLoader.MainForm.ClientRectangle.Height
         End If

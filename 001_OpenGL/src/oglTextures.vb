@@ -89,7 +89,7 @@ Module oglTextures
             'Load a texture.
             GL.glTexImage2D(GL.GL_TEXTURE_2D, 0, GL.GL_RGB8, _
                             MyImg.Width, MyImg.Height, 0, GL.GL_BGR_EXT, GL.GL_UNSIGNED_BYTE, _
-                            New IntPtr(MyBMP.Scan0.ToInt32()))
+                            MyBMP.Scan0)
 
             ' Unlocked only after glTexImage2D has copied the pixels. On an exception it is
             ' skipped, but DoErrorFatal then ends the process.
