@@ -1,0 +1,21 @@
+# Builds the stand-in for Windows' GL host (stubs/), the VBGL library, the game, the WebGL example
+# and the tests, and runs the tests. The tests, the game and the example need an X display.
+export LD_LIBRARY_PATH := $(CURDIR)/stubs$(if $(LD_LIBRARY_PATH),:$(LD_LIBRARY_PATH))
+BIN = bin/Debug/net48
+
+test: build
+	cd 001_OpenGL/tests/$(BIN) && mono xunit.console.exe OpenGL.Tests.dll $(CURDIR)/002_VBGL/tests/$(BIN)/VBGL.Tests.dll
+
+build:
+	$(MAKE) -C stubs
+	dotnet build 001_OpenGL/tests
+	dotnet build 002_VBGL/tests
+	dotnet build 002_VBGL/example
+
+game: build
+	mono 001_OpenGL/src/$(BIN)/OpenGL.exe
+
+example: build
+	mono 002_VBGL/example/$(BIN)/Example.exe
+
+.PHONY: test build game example
