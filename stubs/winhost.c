@@ -139,7 +139,7 @@ static void trim_to_parent(Window window)
         (own.width > shown.width || own.height > shown.height)) {
         XResizeWindow(display, window, own.width < shown.width ? own.width : shown.width,
                       own.height < shown.height ? own.height : shown.height);
-        XFlush(display);
+        XSync(display, False);
     }
 }
 
