@@ -83,12 +83,12 @@ int GetPixelFormat(void *hdc)
 int SetPixelFormat(void *hdc, int format, const PIXELFORMATDESCRIPTOR *pfd)
 {
     XVisualInfo *visual = window_visual((Window)hdc);
-    int own = visual && format == (int)visual->visualid;
+    int own = visual && format == (int)visual->visualid, current = GetPixelFormat(hdc);
 
     (void)pfd;
     if (visual)
         XFree(visual);
-    if (!own || (GetPixelFormat(hdc) && GetPixelFormat(hdc) != format))
+    if (!own || (current && current != format))
         return 0;
     for (int i = 0; i < MAX_DEVICES; i++)
         if (formats[i].window == (Window)hdc || !formats[i].window) {
