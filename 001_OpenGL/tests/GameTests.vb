@@ -9,13 +9,24 @@ Public Class GameTests
     Private Const GL_VIEWPORT As UInteger = &HBA2UI
 
     ' Starts the game as a user does, through mdlLoader.Main. Between frames, each step is taken in
-    ' turn, Interval milliseconds after the last, until one fails. Then the window is closed, and
-    ' Main returns once the game has ended.
+    ' turn once Interval milliseconds have passed since the last and, unless the game is paused, two
+    ' frames have been drawn since: however slow they are, the second is drawn after the step and
+    ' after the stand-in's trim of the window, which loses the first frame the window shows. Once a
+    ' step fails or all are taken, the window is closed, and Main returns once the game has ended.
     Private Shared Sub Play(Interval As Integer, ParamArray Steps() As Action)
         Dim Failure As Exception = Nothing
-        Dim Index As Integer = 0
-        Using Ticker As New Timer With {.Interval = Interval}
+        Dim Index, Frames, Seen As Integer
+        Dim Running As Boolean
+        Dim Due As Integer = Environment.TickCount + Interval
+        Using Ticker As New Timer With {.Interval = 10}
             AddHandler Ticker.Tick, Sub()
+                                        ' While running, FPS.Count goes up by one a frame and back to 0
+                                        ' at 100; a resume, which a step or the loop's start makes, sets it
+                                        ' to 0 too.
+                                        If Running And oglMain.OpenGLStatus = 3 Then Frames += (mdlTime.FPS.Count - Seen + 100) Mod 100
+                                        Running = oglMain.OpenGLStatus = 3
+                                        Seen = mdlTime.FPS.Count
+                                        If Environment.TickCount < Due Or (Frames < 2 And oglMain.OpenGLStatus <> 2) Then Return
                                         Ticker.Stop()
                                         Try
                                             If Index < Steps.Length Then Steps(Index)()
@@ -23,6 +34,9 @@ Public Class GameTests
                                         Catch e As Exception
                                             Failure = e
                                         End Try
+                                        Frames = 0
+                                        Seen = mdlTime.FPS.Count
+                                        Due = Environment.TickCount + Interval
                                         If Failure Is Nothing And Index <= Steps.Length Then
                                             Ticker.Start()
                                         Else

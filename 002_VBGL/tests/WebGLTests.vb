@@ -14,11 +14,13 @@ Public Class WebGLTests
     End Sub
 
     ' Hosts the control, readies it with a click and runs it with the next. While it runs, each
-    ' step is taken in turn, 100 milliseconds after the last, until one fails; then a click stops
-    ' it. Returns the last status.
+    ' step is taken in turn, at least 100 milliseconds after the last and once a frame has been drawn
+    ' since, however slow the frames are (the stand-in never trims a control's window, so no frame
+    ' is lost), until one fails; then a click stops it. Returns the last status.
     Private Shared Function RunDemo(ParamArray Steps() As Action(Of WebGL)) As Byte
         Dim Failure As Exception = Nothing
         Dim Index As Integer = 0
+        Dim Turned As Double = 0
         Using Host As New Form With {.ClientSize = New Size(200, 150)}, Ticker As New Timer With {.Interval = 100}
             Dim Demo As New WebGL With {.Dock = DockStyle.Fill}
             Host.Controls.Add(Demo)
@@ -26,6 +28,8 @@ Public Class WebGLTests
             Click(Demo)
             Assert.Equal(1, Demo.OGLStatus)
             AddHandler Ticker.Tick, Sub()
+                                        ' Every frame turns the triangle.
+                                        If Demo.Rotation = Turned Then Return
                                         Ticker.Stop()
                                         Try
                                             Steps(Index)(Demo)
@@ -33,6 +37,7 @@ Public Class WebGLTests
                                         Catch e As Exception
                                             Failure = e
                                         End Try
+                                        Turned = Demo.Rotation
                                         If Failure Is Nothing And Index < Steps.Length Then
                                             Ticker.Start()
                                         Else
