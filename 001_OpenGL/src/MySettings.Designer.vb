@@ -20,6 +20,8 @@ Partial Friend NotInheritable Class MySettings
                     Finally
                         System.Threading.Monitor.Exit(m_SyncObject)
                     End Try
+                Else
+                    System.Threading.Monitor.Exit(m_SyncObject)
                 End If
             End If
             Return m_Value

@@ -178,9 +178,9 @@ Friend Module mdlGame
     Private Function NormalizeAngle(ByVal Ang As Double) As Double
         If Ang >= 0 Then
             ' For example, 400 gives 40 and -30 gives 330.
-            Return (Ang - (Convert.ToInt32(Ang) \ 360) * 360)
+            Return (Ang - (Convert.ToInt32(Math.Truncate(Ang)) \ 360) * 360)
         Else
-            Return (Ang + ((Convert.ToInt32(Ang) \ 360) + 1) * 360)
+            Return (Ang + ((Convert.ToInt32(Math.Truncate(Ang)) \ 360) + 1) * 360)
         End If
     End Function
 

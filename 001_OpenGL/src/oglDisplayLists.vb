@@ -68,12 +68,12 @@ Friend Module oglDisplayLists
     End Sub
 
     Public Sub LoadLevelLists()
+        ' Deletes the brick slots from ListsBricksStart to the old upper bound before they are
+        ' regenerated.
+        ClearLists(UBound(MyLists), ListsBricksStart)
+
         ' Preserve keeps the four fixed ids. For example, 3 brick types give slots 0 to 6.
         ReDim Preserve MyLists(oglDisplayListsCount - 1 + mdlFiles.LevelBrickTypesCount)
-
-        ' Deletes the brick slots from ListsBricksStart to the new upper bound before they are
-        ' regenerated.
-        ClearLists(oglDisplayListsCount - 1 + mdlFiles.LevelBrickTypesCount, ListsBricksStart)
 
         oglShapes.QuadObj = VBGL.GLU.gluNewQuadric()
 

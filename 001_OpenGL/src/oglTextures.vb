@@ -38,12 +38,12 @@ Module oglTextures
     Public Sub LoadLevelTextures()
         Dim i As Integer
 
+        ' Frees all of the previous level's textures before the array is resized and their slots
+        ' are refilled.
+        ClearTextures(UBound(MyTextures), TexturesBricksStart)
         ' Preserve keeps the fixed textures in slots 0 to 7. Call this after LoadLevel, which sets
         ' TextureBricksCount from the level file.
         ReDim Preserve MyTextures(oglTexturesCount - 1 + TextureBricksCount)
-        ' Frees the previous level's textures before their slots are refilled. GL skips a zero
-        ' name, so slots that were never filled are ignored.
-        ClearTextures(oglTexturesCount - 1 + TextureBricksCount, TexturesBricksStart)
         For i = 1 To TextureBricksCount
             LoadTexture(DataPath & "Tex" & i.ToString.Trim & ".bmp", TexturesBricksStart + i - 1, True)
         Next
@@ -74,7 +74,7 @@ Module oglTextures
 
             ' Format24bppRgb stores each pixel as blue, green, red bytes, which is why the upload
             ' uses GL_BGR_EXT.
-            GL.glPixelStorei(GL.GL_UNPACK_ALIGNMENT, 1) 'We use 1 byte-alignment.
+            GL.glPixelStorei(GL.GL_UNPACK_ALIGNMENT, 4) 'Locked rows are padded to 4 bytes.
 
             GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_MIN_FILTER, GL.GL_LINEAR)    'Interpolate textures. 
             GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_MAG_FILTER, GL.GL_LINEAR)
@@ -94,6 +94,7 @@ Module oglTextures
             ' Unlocked only after glTexImage2D has copied the pixels. On an exception it is
             ' skipped, but DoErrorFatal then ends the process.
             MyImg.UnlockBits(MyBMP) 'Unlock the bitmap data.
+            MyImg.Dispose()
 
         Catch e As Exception
             ' Any failure, including a missing or unreadable file, ends the game here.

@@ -13,7 +13,10 @@ Public Class GameTests
     ' frames have been drawn since: however slow they are, the second is drawn after the step and
     ' after the stand-in's trim of the window, which loses the first frame the window shows. Once a
     ' step fails or all are taken, the window is closed, and Main returns once the game has ended.
+    ' The game runs under a culture that writes decimals with a comma, as many users' machines do.
     Private Shared Sub Play(Interval As Integer, ParamArray Steps() As Action)
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Dim Failure As Exception = Nothing
         Dim Index, Frames, Seen As Integer
         Dim Running As Boolean
@@ -46,6 +49,7 @@ Public Class GameTests
             Ticker.Start()
             mdlLoader.Main()
         End Using
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
         If Failure IsNot Nothing Then Throw New Exception(Failure.Message, Failure)
     End Sub
 

@@ -16,6 +16,8 @@ Partial Friend NotInheritable Class MySettings
                     Finally
                         Global.System.Threading.Monitor.Exit(m_SyncObject)
                     End Try
+                Else
+                    Global.System.Threading.Monitor.Exit(m_SyncObject)
                 End If
             End If
             Return m_Value
