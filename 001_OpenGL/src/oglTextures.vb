@@ -29,9 +29,6 @@ Module oglTextures
         LoadTexture(DataPath & "Lose.bmp", 5, True)
         LoadTexture(DataPath & "Points.bmp", 6, True)
         LoadTexture(DataPath & "Digits.bmp", 7, True)
-        ' Ignores the error raised when no bitmap was loaded and MyImg is Nothing.
-        On Error Resume Next
-        MyImg.Dispose()
     End Sub
 
     'Load the textures required by the new level.
@@ -47,9 +44,6 @@ Module oglTextures
         For i = 1 To TextureBricksCount
             LoadTexture(DataPath & "Tex" & i.ToString.Trim & ".bmp", TexturesBricksStart + i - 1, True)
         Next
-
-        On Error Resume Next
-        MyImg.Dispose()
     End Sub
 
     'Load the given bitmap texture from TexurePath to TextureIndex index in mytextures array. If Repeat is TRUE, repeating textures are used.
