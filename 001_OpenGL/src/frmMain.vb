@@ -32,7 +32,7 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        Dim Temp As UInteger
+        Dim ErrorCode As UInteger
 
         ' "a" toggles pause by hand. "e" shows one pending OpenGL error code, which glGetError
         ' also clears. Space is the only game key.
@@ -44,8 +44,8 @@ Public Class frmMain
                     oglMain.DeactivateOpenGL()
                 End If
             Case "e"
-                Temp = VBGL.GL.glGetError()
-                MessageBox.Show(Temp.ToString & ": " & VBGL.GLU.gluwErrorString(Temp))
+                ErrorCode = VBGL.GL.glGetError()
+                MessageBox.Show(ErrorCode.ToString & ": " & VBGL.GLU.gluwErrorString(ErrorCode))
             Case " "
                 mdlGame.InputButton()
         End Select

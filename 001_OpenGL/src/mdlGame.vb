@@ -18,7 +18,7 @@ Friend Module mdlGame
             If GameStarted Then
                 ' Milliseconds since the last frame, turned into seconds. For example, 16 ms gives
                 ' 0.016.
-                SecondsPassed = mdlTime.Timer.Diff / 1000
+                SecondsPassed = mdlTime.Timer.Diff / mdlTime.TIME_UNITS_PER_SECOND
 
 
                 MoveBall()
@@ -52,7 +52,7 @@ Friend Module mdlGame
         If Dist < mdlFiles.BallSize + mdlFiles.BouncerSize Then
             ' The new direction is the line from the bouncer centre to the ball centre, in
             ' degrees, wrapped to 0 to 360.
-            PlaneAng = Math.Atan2(BallPosY - mdlFiles.FieldOffsetsBouncer, BallPosX - BouncerPosX) / (Math.PI / 180)
+            PlaneAng = Math.Atan2(BallPosY - mdlFiles.FieldOffsetsBouncer, BallPosX - BouncerPosX) / DEG_2_RAD
 
             If PlaneAng < 0 Then PlaneAng += 360
 
@@ -79,10 +79,10 @@ Friend Module mdlGame
     End Sub
 
     Private Sub CollisionBallWall()
-        Dim Temp As Double
+        Dim OldVelAng As Double
 
         ' Only a changed angle counts as a bounce. A lost ball triggers no extra step.
-        Temp = BallVelAng
+        OldVelAng = BallVelAng
 
         If BallPosX + mdlFiles.BallSize >= 1 - mdlFiles.FieldBordersSize Then
             ' Side walls mirror the angle horizontally, so 30 becomes 150. The top mirrors it
@@ -97,7 +97,7 @@ Friend Module mdlGame
             GameStatus = 3
         End If
 
-        If Temp <> BallVelAng Then CollisionOccured()
+        If OldVelAng <> BallVelAng Then CollisionOccured()
     End Sub
 
     ''' <summary>
@@ -114,7 +114,7 @@ Friend Module mdlGame
                     CentreY = 1 - mdlFiles.FieldOffsetsTop - (Row + 0.5) * mdlFiles.LevelBricksHeight
 
                     Dist = Math.Sqrt((BallPosX - CentreX) ^ 2 + (BallPosY - CentreY) ^ 2)
-                    PlaneAng = Math.Atan2(BallPosY - CentreY, BallPosX - CentreX) / (Math.PI / 180)
+                    PlaneAng = Math.Atan2(BallPosY - CentreY, BallPosX - CentreX) / DEG_2_RAD
                     If PlaneAng < 0 Then PlaneAng += 360
 
                     If Dist < mdlFiles.BallSize + BrickRadius(PlaneAng) Then
@@ -138,9 +138,9 @@ Friend Module mdlGame
         ' degrees gives 0.05.
         If PlaneAng < mdlFiles.LevelBricksDiagAng Or PlaneAng > 180 - mdlFiles.LevelBricksDiagAng And PlaneAng < 180 + mdlFiles.LevelBricksDiagAng Or _
          PlaneAng > 360 - mdlFiles.LevelBricksDiagAng Then
-            Return Math.Abs(mdlFiles.LevelBricksWidth / 2 / Math.Cos(Ang * (Math.PI / 180)))
+            Return Math.Abs(mdlFiles.LevelBricksWidth / 2 / Math.Cos(Ang * DEG_2_RAD))
         Else
-            Return Math.Abs(mdlFiles.LevelBricksHeight / 2 / Math.Sin(Ang * (Math.PI / 180)))
+            Return Math.Abs(mdlFiles.LevelBricksHeight / 2 / Math.Sin(Ang * DEG_2_RAD))
         End If
     End Function
 
@@ -187,8 +187,8 @@ Friend Module mdlGame
     Private Sub ReCalcBall()
         BallVelAng = NormalizeAngle(BallVelAng)
         ' The velocity is a unit vector. Speed is applied in MoveBall.
-        BallVelX = Math.Cos(BallVelAng * (Math.PI / 180))
-        BallVelY = Math.Sin(BallVelAng * (Math.PI / 180))
+        BallVelX = Math.Cos(BallVelAng * DEG_2_RAD)
+        BallVelY = Math.Sin(BallVelAng * DEG_2_RAD)
     End Sub
 
     Private Sub MoveBall()

@@ -134,7 +134,7 @@ Friend Module oglDraw
     ''' throws on a minus sign.
     ''' </summary>
     Private Sub DrawNumber(ByVal Number As Integer, ByVal PosX As Double, ByVal PosY As Double, ByVal QuadWidth As Double, ByVal QuadHeigth As Double)
-        Dim Temp As Integer
+        Dim Digit As Integer
 
         Dim Digits As Integer = Len(Number.ToString.Trim)
 
@@ -144,18 +144,18 @@ Friend Module oglDraw
 
         VBGL.GL.glBegin(VBGL.GL.GL_QUADS)
         For I As Integer = 1 To Digits
-            Temp = Convert.ToInt32(Number.ToString.Trim.Substring(I - 1, 1))
-            VBGL.GL.glTexCoord2d(Temp / 10, 0)
+            Digit = Convert.ToInt32(Number.ToString.Trim.Substring(I - 1, 1))
+            VBGL.GL.glTexCoord2d(Digit / 10, 0)
             ' Every digit gets an equal slice of QuadWidth.
             VBGL.GL.glVertex2d(PosX + (I - 1) / Digits * QuadWidth, PosY)
 
-            VBGL.GL.glTexCoord2d((Temp + 1) / 10, 0)
+            VBGL.GL.glTexCoord2d((Digit + 1) / 10, 0)
             VBGL.GL.glVertex2d(PosX + I / Digits * QuadWidth, PosY)
 
-            VBGL.GL.glTexCoord2d((Temp + 1) / 10, 1)
+            VBGL.GL.glTexCoord2d((Digit + 1) / 10, 1)
             VBGL.GL.glVertex2d(PosX + I / Digits * QuadWidth, PosY + QuadHeigth)
 
-            VBGL.GL.glTexCoord2d(Temp / 10, 1)
+            VBGL.GL.glTexCoord2d(Digit / 10, 1)
             VBGL.GL.glVertex2d(PosX + (I - 1) / Digits * QuadWidth, PosY + QuadHeigth)
         Next I
         VBGL.GL.glEnd()

@@ -176,19 +176,19 @@ Friend Module oglMain
     ''' Every query needs a current context.
     ''' </summary>
     Private Sub DisplayInfo()
-        Dim strTemp As String
+        Dim Info As String
 
-        strTemp = "Vendor: " & VBGL.GL.glwGetString(VBGL.GL.GL_VENDOR) & _
+        Info = "Vendor: " & VBGL.GL.glwGetString(VBGL.GL.GL_VENDOR) & _
          vbCrLf & "Renderer: " & VBGL.GL.glwGetString(VBGL.GL.GL_RENDERER) & _
          vbCrLf & "Version: " & VBGL.GL.glwGetString(VBGL.GL.GL_VERSION) & _
          vbCrLf & "Extensions: " & VBGL.GL.glwGetString(VBGL.GL.GL_EXTENSIONS)
-        MessageBox.Show(strTemp)
+        MessageBox.Show(Info)
 
-        strTemp = "Max. Lights: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_LIGHTS).ToString & _
+        Info = "Max. Lights: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_LIGHTS).ToString & _
          vbCrLf & "Max. Modelview Matrix Stack Depth: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_MODELVIEW_STACK_DEPTH).ToString & _
          vbCrLf & "Max. Projection Matrix Stack Depth: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_PROJECTION_STACK_DEPTH).ToString & _
          vbCrLf & "Max. Texture Matrix Stack Depth: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_TEXTURE_STACK_DEPTH).ToString & _
          vbCrLf & "Max. PixelMap Table: " & VBGL.GL.glwGetInteger(VBGL.GL.GL_MAX_PIXEL_MAP_TABLE).ToString
-        MessageBox.Show(strTemp)
+        MessageBox.Show(Info)
     End Sub
 End Module

@@ -111,10 +111,10 @@ Partial Public Class WebGL
         glEnable(GL_LIGHTING)
         ' Specular highlights are computed from the eye position rather than from an infinitely
         ' distant viewer.
-        glLightModeli(GL_LIGHT_MODEL_LOCAL_VIEWER, 1)
+        glLightModeli(GL_LIGHT_MODEL_LOCAL_VIEWER, GL_TRUE)
         ' One-sided lighting. With back faces culled below, back-face lighting would not be seen
         ' anyway.
-        glLightModeli(GL_LIGHT_MODEL_TWO_SIDE, 0)
+        glLightModeli(GL_LIGHT_MODEL_TWO_SIDE, GL_FALSE)
 
         ' Antialiasing
         glEnable(GL_POINT_SMOOTH)
