@@ -140,7 +140,7 @@ Module mdlFiles
                 LevelBricks(i - 1).OnDestroyChangeTo = Convert.ToInt32(Node("OnDestroyChangeTo").InnerText)
                 ' Only the exact text "0" means False; anything else, including empty text, means
                 ' True.
-                LevelBricks(i - 1).AllowsVictory = Convert.ToBoolean(IIf(Node("AllowsVictory").InnerText = "0", False, True))
+                LevelBricks(i - 1).AllowsVictory = Node("AllowsVictory").InnerText <> "0"
             Next
 
             'Load the rows of bricks.
@@ -155,7 +155,7 @@ Module mdlFiles
                 ' Splits on single spaces, so a doubled space yields an empty entry that fails to
                 ' convert and ends the game. Entries beyond LevelBricksInRow are ignored; fewer
                 ' entries raise an error.
-                RowData = Node.InnerText.Split(Convert.ToChar(" "))
+                RowData = Node.InnerText.Split(" "c)
                 For j = 1 To LevelBricksInRow
                     ' Row entries are 1-based type numbers. A 0, or a number above
                     ' LevelBrickTypesCount, is out of range and ends the game.

@@ -73,8 +73,8 @@ Module oglTextures
             GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_MIN_FILTER, GL.GL_LINEAR)    'Interpolate textures. 
             GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_MAG_FILTER, GL.GL_LINEAR)
 
-            GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_WRAP_S, Convert.ToInt32(IIf(Repeat, GL.GL_REPEAT, GL.GL_CLAMP))) 'Repeat
-            GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_WRAP_T, Convert.ToInt32(IIf(Repeat, GL.GL_REPEAT, GL.GL_CLAMP)))
+            GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_WRAP_S, If(Repeat, GL.GL_REPEAT, GL.GL_CLAMP)) 'Repeat
+            GL.glTexParameteri(GL.GL_TEXTURE_2D, GL.GL_TEXTURE_WRAP_T, If(Repeat, GL.GL_REPEAT, GL.GL_CLAMP))
 
             ' GL_MODULATE multiplies each texel by the lit material colour, so a brick's colour
             ' tints its texture.

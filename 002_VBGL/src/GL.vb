@@ -141,8 +141,7 @@ Public Module GL
     ''' unknown name).
     ''' </summary>
     Public Function glwGetString(ByVal name As UInteger) As String
-        tmpIntPtr = glGetString(name)
-        Return Marshal.PtrToStringAnsi(tmpIntPtr)
+        Return Marshal.PtrToStringAnsi(glGetString(name))
     End Function
 
     ''' <summary>

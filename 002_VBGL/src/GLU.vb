@@ -43,8 +43,7 @@ Public Module GLU
     ''' The text of a GL or GLU error code, or Nothing for a code that GLU does not know.
     ''' </summary>
     Public Function gluwErrorString(ByVal errorCode As UInteger) As String
-        tmpIntPtr = gluErrorString(errorCode)
-        Return Marshal.PtrToStringAnsi(tmpIntPtr)
+        Return Marshal.PtrToStringAnsi(gluErrorString(errorCode))
     End Function
 
 End Module

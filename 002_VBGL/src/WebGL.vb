@@ -169,10 +169,8 @@ Partial Public Class WebGL
     '*******************************************************
 
     Private Sub PreDraw()
-        Dim Ambient(3) As Single
-
         ' Global ambient light
-        Ambient = New Single() {0.1F, 0.1F, 0.1F, 1.0F}
+        Dim Ambient() As Single = {0.1F, 0.1F, 0.1F, 1.0F}
         glLightModelfv(GL_LIGHT_MODEL_AMBIENT, Ambient(0))
 
         ' Light 0
