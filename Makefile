@@ -4,18 +4,18 @@ export LD_LIBRARY_PATH := $(CURDIR)/stubs$(if $(LD_LIBRARY_PATH),:$(LD_LIBRARY_P
 BIN = bin/Debug/net48
 
 test: build
-	cd 001_OpenGL/tests/$(BIN) && mono xunit.console.exe OpenGL.Tests.dll $(CURDIR)/002_VBGL/tests/$(BIN)/VBGL.Tests.dll
+	cd OpenGL/tests/$(BIN) && mono xunit.console.exe OpenGL.Tests.dll $(CURDIR)/VBGL/tests/$(BIN)/VBGL.Tests.dll
 
 build:
 	$(MAKE) -C stubs
-	dotnet build 001_OpenGL/tests
-	dotnet build 002_VBGL/tests
-	dotnet build 002_VBGL/example
+	dotnet build OpenGL/tests
+	dotnet build VBGL/tests
+	dotnet build VBGL/example
 
 game: build
-	mono 001_OpenGL/src/$(BIN)/OpenGL.exe
+	mono OpenGL/src/$(BIN)/OpenGL.exe
 
 example: build
-	mono 002_VBGL/example/$(BIN)/Example.exe
+	mono VBGL/example/$(BIN)/Example.exe
 
 .PHONY: test build game example
